@@ -171,7 +171,7 @@ DefaultEvent("OnMouseLeftButtonDown")> Public Class DynamicXaml
             Page.Session("xaml_" & Me.ClientID) = tmpxamlcode
         End If
 
-        Dim js1 As String = Page.ClientScript.GetCallbackEventReference(Me, "para", "ClientReceiver", "")
+        Dim js1 As String = Page.ClientScript.GetCallbackEventReference(Me, "para", "ClientReceiver", "null")
         Dim script As String
         script = vbNewLine
         script += "function ClientReceiver(dat)     { setTimeout(dat,1); }" & vbNewLine
