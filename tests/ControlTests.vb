@@ -138,8 +138,9 @@ Public Class ControlTests
         Assert.Contains("Source=""" & site.BaseUrl & "LeftMenu.aspx?RenderSound2=True""", xaml)
         Assert.Equal(File.ReadAllBytes(Path.Combine(site.Root, "src", "My", "dong.mp3")), browser.GetBytes("LeftMenu.aspx?RenderSound1=True"))
         Assert.Equal(File.ReadAllBytes(Path.Combine(site.Root, "src", "My", "Pop_up.mp3")), browser.GetBytes("LeftMenu.aspx?RenderSound2=True"))
-        browser.GetText("LeftMenu.aspx")
-        Assert.Equal("", browser.GetText("LeftMenu.aspx?RenderXaml=True&key=Menu1"))
+        browser = New Browser(site, "Session")
+        browser.GetText("Canvas.aspx")
+        Assert.Equal("", browser.GetText("LeftMenu.aspx?RenderXaml=True&key=other"))
     End Sub
 
 End Class

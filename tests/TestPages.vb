@@ -46,6 +46,8 @@ Public Class CanvasPage
                 Catch ex As Exception
                     Result.Text &= "|" & ex.Message
                 End Try
+            Case "Session"
+                Session("other") = "private"
             Case "Template"
                 Result.Text = Canvas1.GetXamlTemplate("Template.xaml")
         End Select
