@@ -4,8 +4,8 @@ Imports System.Net.Http
 Imports System.Net.Sockets
 
 ''' <summary>
-''' Serves a copy of tests/Site, with the built assemblies in its bin/, through serve.sh on free
-''' loopback ports for the tests of one class.
+''' Serves a copy of tests/Site, with the example's web.config and the built assemblies in its
+''' bin/, through serve.sh on free loopback ports for the tests of one class.
 ''' </summary>
 Public Class SiteFixture
     Implements IDisposable
@@ -25,6 +25,7 @@ Public Class SiteFixture
         For Each f As String In Directory.GetFiles(Path.Combine(Root, "tests", "Site"))
             File.Copy(f, Path.Combine(siteDir, Path.GetFileName(f)))
         Next
+        File.Copy(Path.Combine(Root, "example", "web.config"), Path.Combine(siteDir, "web.config"))
         For Each name As String In {"EvleNex.dll", "Microsoft.Web.Preview.dll", "EvleNex.Tests.dll"}
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(siteDir, "bin", name))
         Next
