@@ -106,8 +106,10 @@ DefaultEvent("OnMouseLeftButtonDown")> Public Class DynamicXaml
             'this page is render xaml code
             Page.Response.Clear()
             Page.Response.ContentType = "text/plain"
-            Page.Response.Write(Page.Session(Page.Request("key")))
-            Page.Session(Page.Request("key")) = Nothing
+            If Left(Page.Request("key"), 5) = "xaml_" Then
+                Page.Response.Write(Page.Session(Page.Request("key")))
+                Page.Session(Page.Request("key")) = Nothing
+            End If
             Page.Response.End()
         End If
         If UpdatePanelID <> "" Then
@@ -149,13 +151,13 @@ DefaultEvent("OnMouseLeftButtonDown")> Public Class DynamicXaml
     Private Sub DynamicXaml_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         If XamlCode <> "" Then
 
-            XamlUrl = Page.Request.Url.AbsoluteUri & "?RenderXaml=True&key=xaml_" & Me.ClientID
+            XamlUrl = Page.Request.Url.AbsoluteUri & IIf(Page.Request.Url.Query = "", "?", "&") & "RenderXaml=True&key=xaml_" & Me.ClientID
             Page.Session("xaml_" & Me.ClientID) = XamlCode
 
         End If
         If BlankCanvas Then
 
-            XamlUrl = Page.Request.Url.AbsoluteUri & "?RenderXaml=True&key=xaml_" & Me.ClientID
+            XamlUrl = Page.Request.Url.AbsoluteUri & IIf(Page.Request.Url.Query = "", "?", "&") & "RenderXaml=True&key=xaml_" & Me.ClientID
             Dim tmpxamlcode As String = ""
             tmpxamlcode += vbNewLine + "<Canvas "
             tmpxamlcode += vbNewLine + vbTab + "xmlns='http://schemas.microsoft.com/client/2007'"

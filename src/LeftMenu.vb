@@ -147,12 +147,13 @@ Public Class LeftMenu
 
         LeftMeunXaml = Replace(LeftMeunXaml, "$MenuItem$", MenuItemStr)
         LeftMeunXaml = Replace(LeftMeunXaml, "$Menu_Background_ImageSource$", MenuBackgroundImageUrl)
-        LeftMeunXaml = Replace(LeftMeunXaml, "$sound1$", Page.Request.Url.AbsoluteUri & "?RenderSound1=True")
-        LeftMeunXaml = Replace(LeftMeunXaml, "$sound2$", Page.Request.Url.AbsoluteUri & "?RenderSound2=True")
+        Dim PageUrl As String = Page.Request.Url.AbsoluteUri & IIf(Page.Request.Url.Query = "", "?", "&")
+        LeftMeunXaml = Replace(LeftMeunXaml, "$sound1$", System.Security.SecurityElement.Escape(PageUrl & "RenderSound1=True"))
+        LeftMeunXaml = Replace(LeftMeunXaml, "$sound2$", System.Security.SecurityElement.Escape(PageUrl & "RenderSound2=True"))
 
         ' The session key ties the markup to this control's ClientID, so several menus on one page
         ' keep separate entries.
-        XamlUrl = Page.Request.Url.AbsoluteUri & "?RenderXaml=True&key=xaml_" & ClientID
+        XamlUrl = PageUrl & "RenderXaml=True&key=xaml_" & ClientID
         Page.Session("xaml_" & ClientID) = LeftMeunXaml
 
         Dim LeftMeunJs As String = My.Resources.LeftMenu_JavaScript

@@ -23,6 +23,11 @@ Public Class ControlTests
         Assert.Equal(site.BaseUrl & "Canvas.aspx?RenderXaml=True&key=xaml_Canvas1", source)
         Assert.Equal("<Canvas x:Name='fromCode' />", browser.GetText(source))
         Assert.Equal("", browser.GetText(source))
+        source = XamlSource(browser.GetText("Canvas.aspx?page=2"))
+        Assert.Equal(site.BaseUrl & "Canvas.aspx?page=2&RenderXaml=True&key=xaml_Canvas1", source)
+        Assert.Equal("<Canvas x:Name='fromCode' />", browser.GetText(source))
+        browser = New Browser(site, "Session")
+        Assert.Equal("", browser.GetText("Canvas.aspx?RenderXaml=True&key=other"))
     End Sub
 
     <Fact>
@@ -138,6 +143,7 @@ Public Class ControlTests
         Assert.Contains("Source=""" & site.BaseUrl & "LeftMenu.aspx?RenderSound2=True""", xaml)
         Assert.Equal(File.ReadAllBytes(Path.Combine(site.Root, "src", "My", "dong.mp3")), browser.GetBytes("LeftMenu.aspx?RenderSound1=True"))
         Assert.Equal(File.ReadAllBytes(Path.Combine(site.Root, "src", "My", "Pop_up.mp3")), browser.GetBytes("LeftMenu.aspx?RenderSound2=True"))
+        Assert.Contains("<MediaElement", browser.GetText(XamlSource(browser.GetText("LeftMenu.aspx?page=2"))))
         browser = New Browser(site, "Session")
         browser.GetText("Canvas.aspx")
         Assert.Equal("", browser.GetText("LeftMenu.aspx?RenderXaml=True&key=other"))

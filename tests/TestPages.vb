@@ -1,5 +1,5 @@
 ' Code of the test site's Canvas.aspx (tests/Site). A test picks what the page does with the
-' "job" cookie, so that the page's own address carries no query string.
+' "job" cookie.
 Public Class CanvasPage
     Inherits System.Web.UI.Page
 
