@@ -347,7 +347,7 @@ DefaultEvent("OnMouseLeftButtonDown")> Public Class DynamicXaml
         Dim xamlCode As String = ""
         xamlCode &= "<Rectangle  xmlns:x=""http://schemas.microsoft.com/winfx/2006/xaml"" x:Name=""" & xName & """ Width=""" & width & """ Height=""" & height & """  Opacity=""" & opacity & """ "
         xamlCode &= "  Stroke=""" & BorderColor & """ Canvas.Left=""" & x & """ Canvas.Top=""" & y & """ >"
-        xamlCode &= "<Rectangle.Fill><ImageBrush ImageSource=""" & pictureURL & """ Stretch=""Fill"" /></Rectangle.Fill>"
+        xamlCode &= "<Rectangle.Fill><ImageBrush ImageSource=""" & System.Security.SecurityElement.Escape(pictureURL) & """ Stretch=""Fill"" /></Rectangle.Fill>"
         xamlCode &= "</Rectangle>"
         CreateXamlElement(xamlCode, CanvasName)
     End Sub
@@ -366,7 +366,7 @@ DefaultEvent("OnMouseLeftButtonDown")> Public Class DynamicXaml
     Public Sub DrawString(x As Integer, y As Integer, width As Integer, height As Integer, FontSize As Integer, FillColor As String, words As String)
 
         Dim tmpxaml As String = ""
-        tmpxaml &= "<TextBlock Text=""" & words & """ Width=""" & width & """ Height=""" & height & """ FontSize=""" & FontSize & """ "
+        tmpxaml &= "<TextBlock Text=""" & System.Security.SecurityElement.Escape(words) & """ Width=""" & width & """ Height=""" & height & """ FontSize=""" & FontSize & """ "
         tmpxaml &= " Foreground=""" & FillColor & """ Canvas.Left=""" & x & """ Canvas.Top=""" & y & """ />"
         CreateXamlElement(tmpxaml)
 
@@ -374,7 +374,7 @@ DefaultEvent("OnMouseLeftButtonDown")> Public Class DynamicXaml
     Public Sub DrawString(xName As String, x As Integer, y As Integer, width As Integer, height As Integer, FontSize As Integer, FillColor As String, words As String)
 
         Dim tmpxaml As String = ""
-        tmpxaml &= "<TextBlock xmlns:x=""http://schemas.microsoft.com/winfx/2006/xaml"" x:Name=""" & xName & """ Text=""" & words & """ Width=""" & width & """ Height=""" & height & """ FontSize=""" & FontSize & """ "
+        tmpxaml &= "<TextBlock xmlns:x=""http://schemas.microsoft.com/winfx/2006/xaml"" x:Name=""" & xName & """ Text=""" & System.Security.SecurityElement.Escape(words) & """ Width=""" & width & """ Height=""" & height & """ FontSize=""" & FontSize & """ "
         tmpxaml &= " Foreground=""" & FillColor & """ Canvas.Left=""" & x & """ Canvas.Top=""" & y & """ />"
         CreateXamlElement(tmpxaml)
 

@@ -132,7 +132,7 @@ Public Class LeftMenu
             Dim MenuItemStr1 As String = My.Resources.LeftMenu_MenuItem
             ' The generated name "itemN" must match the sender.Name test in the click code below.
             MenuItemStr1 = Replace(MenuItemStr1, "$MenuName$", "item" & index)
-            MenuItemStr1 = Replace(MenuItemStr1, "$MenuText$", Item.Text)
+            MenuItemStr1 = Replace(MenuItemStr1, "$MenuText$", System.Security.SecurityElement.Escape(Item.Text))
             MenuItemStr1 = Replace(MenuItemStr1, "$Top$", Top)
             MenuItemStr1 = Replace(MenuItemStr1, "$data$", GetTextPathData(Item.Text, "微軟正黑體", 16))
 
@@ -146,7 +146,7 @@ Public Class LeftMenu
         Dim LeftMeunXaml As String = My.Resources.LeftMenu_XamlCode
 
         LeftMeunXaml = Replace(LeftMeunXaml, "$MenuItem$", MenuItemStr)
-        LeftMeunXaml = Replace(LeftMeunXaml, "$Menu_Background_ImageSource$", MenuBackgroundImageUrl)
+        LeftMeunXaml = Replace(LeftMeunXaml, "$Menu_Background_ImageSource$", System.Security.SecurityElement.Escape(MenuBackgroundImageUrl))
         Dim PageUrl As String = Page.Request.Url.AbsoluteUri & IIf(Page.Request.Url.Query = "", "?", "&")
         LeftMeunXaml = Replace(LeftMeunXaml, "$sound1$", System.Security.SecurityElement.Escape(PageUrl & "RenderSound1=True"))
         LeftMeunXaml = Replace(LeftMeunXaml, "$sound2$", System.Security.SecurityElement.Escape(PageUrl & "RenderSound2=True"))

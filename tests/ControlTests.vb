@@ -45,9 +45,9 @@ Public Class ControlTests
         Dim html As String = New Browser(site, "Drawing").GetText("Canvas.aspx")
         Assert.Contains("CreateXaml('Canvas1','\u003cLine X1=\""0\"" Y1=\""0\"" X2=\""10\"" Y2=\""20\""  Stroke=\""Red\"" Canvas.Left=\""1\"" Canvas.Top=\""2\"" /\u003e','');", html)
         Assert.Matches("CreateXaml\('Canvas1','\\u003cRectangle [^']*x:Name=\\""rect\\""[^']*Canvas.Left=\\""3\\"" Canvas.Top=\\""4\\"" /\\u003e','layer'\);", html)
-        Assert.Matches("CreateXaml\('Canvas1','[^']*\\u003cImageBrush ImageSource=\\""pic.png\\""[^']*','layer'\);", html)
+        Assert.Matches("CreateXaml\('Canvas1','[^']*\\u003cImageBrush ImageSource=\\""pic.ashx\?id=1\\u0026amp;w=8\\""[^']*','layer'\);", html)
         Assert.Contains("x:Name=\""ell\"" Width=\""50\"" Height=\""60\""", html)
-        Assert.Contains("\u003cTextBlock Text=\""Tom\'s \u003cb\u003e \u0026 \""x\""\"" Width=\""100\""", html)
+        Assert.Contains("\u003cTextBlock Text=\""Tom\u0026apos;s \u0026lt;b\u0026gt; \u0026amp; \u0026quot;x\u0026quot;\"" Width=\""100\""", html)
     End Sub
 
     <Fact>

@@ -18,7 +18,7 @@ Public Class CanvasPage
             Case "Drawing"
                 Canvas1.Line(1, 2, 11, 22, "Red")
                 Canvas1.Rectangle("layer", "rect", 3, 4, 30, 40, "Green", "Black")
-                Canvas1.Picture("layer", "pic", "pic.png", 0, 0, 8, 8, "White", "Black")
+                Canvas1.Picture("layer", "pic", "pic.ashx?id=1&w=8", 0, 0, 8, 8, "White", "Black")
                 Canvas1.Ellipse("ell", 5, 6, 50, 60, "Yellow", "Black")
                 Canvas1.DrawString(7, 8, 100, 20, 12, "Black", "Tom's <b> & ""x""")
             Case "Commands"
