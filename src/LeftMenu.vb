@@ -121,7 +121,7 @@ Public Class LeftMenu
 
         Return ret
     End Function
-    Private Sub DynamicXaml_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
+    Private Sub LeftMenu_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
         Dim MenuItemStr As String = ""
         Dim MenuClickCode As String = ""
         ' Items are stacked 30 units apart from 6: item0 at 6, item1 at 36, item2 at 66.
@@ -143,22 +143,22 @@ Public Class LeftMenu
             index += 1
         Next
 
-        Dim LeftMeunXaml As String = My.Resources.LeftMenu_XamlCode
+        Dim LeftMenuXaml As String = My.Resources.LeftMenu_XamlCode
 
-        LeftMeunXaml = Replace(LeftMeunXaml, "$MenuItem$", MenuItemStr)
-        LeftMeunXaml = Replace(LeftMeunXaml, "$Menu_Background_ImageSource$", System.Security.SecurityElement.Escape(MenuBackgroundImageUrl))
+        LeftMenuXaml = Replace(LeftMenuXaml, "$MenuItem$", MenuItemStr)
+        LeftMenuXaml = Replace(LeftMenuXaml, "$Menu_Background_ImageSource$", System.Security.SecurityElement.Escape(MenuBackgroundImageUrl))
         Dim PageUrl As String = Page.Request.Url.AbsoluteUri & IIf(Page.Request.Url.Query = "", "?", "&")
-        LeftMeunXaml = Replace(LeftMeunXaml, "$sound1$", System.Security.SecurityElement.Escape(PageUrl & "RenderSound1=True"))
-        LeftMeunXaml = Replace(LeftMeunXaml, "$sound2$", System.Security.SecurityElement.Escape(PageUrl & "RenderSound2=True"))
+        LeftMenuXaml = Replace(LeftMenuXaml, "$sound1$", System.Security.SecurityElement.Escape(PageUrl & "RenderSound1=True"))
+        LeftMenuXaml = Replace(LeftMenuXaml, "$sound2$", System.Security.SecurityElement.Escape(PageUrl & "RenderSound2=True"))
 
         ' The session key ties the markup to this control's ClientID, so several menus on one page
         ' keep separate entries.
         XamlUrl = PageUrl & "RenderXaml=True&key=xaml_" & ClientID
-        Page.Session("xaml_" & ClientID) = LeftMeunXaml
+        Page.Session("xaml_" & ClientID) = LeftMenuXaml
 
-        Dim LeftMeunJs As String = My.Resources.LeftMenu_JavaScript
-        LeftMeunJs = Replace(LeftMeunJs, "$MenuItemClick$", MenuClickCode)
-        Page.ClientScript.RegisterStartupScript(Me.[GetType](), UniqueID, LeftMeunJs, True)
+        Dim LeftMenuJs As String = My.Resources.LeftMenu_JavaScript
+        LeftMenuJs = Replace(LeftMenuJs, "$MenuItemClick$", MenuClickCode)
+        Page.ClientScript.RegisterStartupScript(Me.[GetType](), UniqueID, LeftMenuJs, True)
     End Sub
 
 End Class
