@@ -34,12 +34,12 @@ Public Class LeftMenu
    Category("Appearance"), _
    Bindable(True), _
     Localizable(True)> _
-    Public Property Text() As [String]
+    Public Property Text() As String
         Get
-            Dim s As [String] = CStr(ViewState("Text"))
-            Return If(s Is Nothing, [String].Empty, s)
+            Dim s As String = ViewState("Text")
+            Return If(s Is Nothing, String.Empty, s)
         End Get
-        Set(value As [String])
+        Set(value As String)
             ViewState("Text") = value
         End Set
     End Property
@@ -107,13 +107,13 @@ Public Class LeftMenu
     ''' Returns the text outline as flattened path markup, laid out from origin 0,0 at the given
     ''' font size.
     ''' </summary>
-    Private Function GetTextPathData(Text As [String], FontFamilyName As [String], FontSize As Integer) As [String]
-        Dim Type As New System.Windows.Media.Typeface(New System.Windows.Media.FontFamily(FontFamilyName), System.Windows.FontStyles.Normal, System.Windows.FontWeights.Normal, System.Windows.FontStretches.Normal)
+    Private Function GetTextPathData(Text As String, FontFamilyName As String, FontSize As Integer) As String
+        Dim typeface As New System.Windows.Media.Typeface(New System.Windows.Media.FontFamily(FontFamilyName), System.Windows.FontStyles.Normal, System.Windows.FontWeights.Normal, System.Windows.FontStretches.Normal)
         'Create a formatted string.
-        Dim fmttext As New System.Windows.Media.FormattedText(Text, New System.Globalization.CultureInfo("zh-tw"), System.Windows.FlowDirection.LeftToRight, Type, FontSize, System.Windows.Media.Brushes.Black)
+        Dim fmttext As New System.Windows.Media.FormattedText(Text, New System.Globalization.CultureInfo("zh-tw"), System.Windows.FlowDirection.LeftToRight, typeface, FontSize, System.Windows.Media.Brushes.Black)
 
         'Create a path geometry to represent the text outline.
-        Dim pathGeom As System.Windows.Media.PathGeometry = fmttext.BuildGeometry(New System.Windows.Point(0.0F, 0.0F)).GetFlattenedPathGeometry()
+        Dim pathGeom As System.Windows.Media.PathGeometry = fmttext.BuildGeometry(New System.Windows.Point(0, 0)).GetFlattenedPathGeometry()
 
         'Convert to a string, print it out (debug only), and return it.
         Dim ret As String = pathGeom.ToString()
@@ -158,7 +158,7 @@ Public Class LeftMenu
 
         Dim LeftMenuJs As String = My.Resources.LeftMenu_JavaScript
         LeftMenuJs = Replace(LeftMenuJs, "$MenuItemClick$", MenuClickCode)
-        Page.ClientScript.RegisterStartupScript(Me.[GetType](), UniqueID, LeftMenuJs, True)
+        Page.ClientScript.RegisterStartupScript(Me.GetType(), UniqueID, LeftMenuJs, True)
     End Sub
 
 End Class
