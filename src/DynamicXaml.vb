@@ -200,13 +200,11 @@ DefaultEvent("OnMouseLeftButtonDown")> Public Class DynamicXaml
         Dim geometry As System.Windows.Media.Geometry = formattedText.BuildGeometry(origin)
         Dim pathGeometry As System.Windows.Media.PathGeometry = geometry.GetFlattenedPathGeometry
 
-        Dim s As String = pathGeometry.ToString()
-        Return s
+        Return pathGeometry.ToString()
 
     End Function
     Public Function GetXamlTemplate(ByVal filename As String) As String
-        Dim tmpstr As String = My.Computer.FileSystem.ReadAllText(IO.Path.GetDirectoryName(Page.Request.PhysicalPath) & "\" & filename)
-        Return tmpstr
+        Return My.Computer.FileSystem.ReadAllText(IO.Path.GetDirectoryName(Page.Request.PhysicalPath) & "\" & filename)
     End Function
     Public Sub CreateXamlElement(ByVal XamlCode As String)
         XamlCode = Replace(XamlCode, vbLf, "")
